@@ -7,8 +7,9 @@ Public Module RunCustomActions
         Dim Installer As New CustomActions.Installer()
 
         For Each Argument As String In args
-            If Argument.StartsWith("/") AndAlso Argument.Contains("=") Then
-                Context.Parameters(Argument.Substring(1, Argument.IndexOf("=") - 1)) = Argument.Substring(Argument.IndexOf("=") + 1)
+            Dim EqualsAt As Integer = Argument.IndexOf("=")
+            If Argument.StartsWith("/") AndAlso EqualsAt > 0 Then
+                Context.Parameters(Argument.Substring(1, EqualsAt - 1)) = Argument.Substring(EqualsAt + 1)
             End If
         Next
         Installer.Context = Context
